@@ -61,7 +61,6 @@ Public Class Custom_Function
                 Application.DoEvents()
             Loop
             Thr.Abort()
-            Thr.DisableComObjectEagerCleanup()
             Return New String() {Html_Txt, AlCookie}
         End Function
     End Class
@@ -124,7 +123,6 @@ Public Class Custom_Function
                     Application.DoEvents()
                 Loop
                 Thr.Abort()
-                Thr.DisableComObjectEagerCleanup()
                 Thr = Nothing
                 Return HexStr_Txt
             Catch ex As System.Net.Sockets.SocketException
