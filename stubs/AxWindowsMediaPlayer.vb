@@ -75,6 +75,11 @@ Namespace AxWMPLib
             e.Graphics.DrawString(Name & vbCrLf & IO.Path.GetFileName(_URL) & vbCrLf & States(playState), Font, Brushes.White, 4, 4)
         End Sub
 
+        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            If disposing Then ClipTimer.Dispose()
+            MyBase.Dispose(disposing)
+        End Sub
+
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub
 
