@@ -30,7 +30,7 @@ Public Class Custom_Function
                     .SetTimeouts(5000, 5000, 5000, 5000)
                     .Open(Header(0).Trim, Header(1).Trim, True)
                     Heads = Split(Header(3).Trim, vbCrLf)
-                    If Heads.Length > 1 Then
+                    If Heads(0) <> "" Then
                         For i = 0 To Heads.Length - 1
                             Head = Split(Heads(i), ": ")
                             .SetRequestHeader(Head(0), Head(1))
@@ -137,6 +137,7 @@ Public Class Custom_Function
                 Buff = New Byte(8192) {}
                 Do While RecLen = 0
                     RecLen = Client.Receive(Buff)
+                    If RecLen = 0 Then Exit Do
                     If RecLen > 0 Then
                         Dim Bytes(RecLen - 1) As Byte
                         Array.Copy(Buff, Bytes, RecLen)
@@ -184,7 +185,7 @@ Public Class Custom_Function
                 Catch ex As System.Exception
                     System.Threading.Thread.Sleep(1000)
                 End Try
-            Loop
+            Loop Until Client Is Nothing
         End Sub
 
         Public Sub Close()
@@ -238,13 +239,13 @@ Public Class Custom_Function
                     For iLoop = 1 To Len(sRawURL)
                         sTmp = Mid(sRawURL, iLoop, 1)
                         If InStr(1, "1234567890ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz:/.?=_-$(){}~&", sTmp) = 0 Then
-                            sTmp = Hex(Asc(sTmp))
+                            sTmp = BitConverter.ToString(System.Text.Encoding.Default.GetBytes(sTmp))
                             If sTmp = "20" Then
                                 sTmp = "+"
                             ElseIf Len(sTmp) = 1 Then
                                 sTmp = "%0" & sTmp
                             Else
-                                sTmp = "%" & sTmp
+                                sTmp = "%" & sTmp.Replace("-", "%")
                             End If
                         End If
                         sRtn = sRtn & sTmp
@@ -298,7 +299,7 @@ Public Class Custom_Function
             Dim Base64 As String
             Dim Bmp As New Bitmap(ImageByte)
             Dim Ms As New MemoryStream
-            Bmp.Save(Ms, Bmp.RawFormat)
+            Bmp.Save(Ms, Imaging.ImageFormat.Png)
             Length = CInt(Ms.Length)
             Bytes = New Byte(Length - 1) {}
             Ms.Position = 0
@@ -493,7 +494,7 @@ Public Class Custom_Function
                 Ms.Flush()
                 Return Convert.ToBase64String(Ms.GetBuffer, 0, Convert.ToInt32(Ms.Length))
             Catch ex As Exception
-                Return SourceStr
+                Return ""
             End Try
         End Function
 
@@ -537,8 +538,9 @@ Public Class Custom_Function
         End Function
 
         Public Function Base64解码(ByVal 输入 As String) As String
-            Dim Bytes() As Byte = Convert.FromBase64String(输入)
+            Dim Bytes() As Byte
             Try
+                Bytes = Convert.FromBase64String(输入)
                 Return System.Text.Encoding.GetEncoding(0).GetString(Bytes)
             Catch ex As Exception
                 MsgBox("对不起，发生了错误..." & vbCrLf & "请重试！", MsgBoxStyle.Exclamation, "对不起！")
@@ -674,7 +676,7 @@ Public Class Custom_Function
             UA_List.Add("Mozilla/5.0 (Windows NT 6.1) AppleWebKit/536.3 (KHTML, like Gecko) Chrome/19.0.1061.1 Safari/536.3")
             UA_List.Add("Mozilla/5.0 (Windows NT 6.2) AppleWebKit/536.3 (KHTML, like Gecko) Chrome/19.0.1061.0 Safari/536.3")
             Rand = New Random
-            Return UA_List(CInt(Rand.Next(UA_List.Count - 1).ToString)).ToString
+            Return UA_List(CInt(Rand.Next(UA_List.Count).ToString)).ToString
         End Function
 
         Public Function CookieGet(ByVal Html As String) As Object
@@ -785,11 +787,14 @@ Public Class Custom_Function
             Dim G As Graphics = Graphics.FromImage(Bmp)
             G.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
             G.CopyFromScreen(Left_X, Top_Y, 0, 0, New Size(Img_Width, Img_Height))
+            G.Dispose()
             Try
                 Bmp.Save(File_Path_Name, Imaging.ImageFormat.Jpeg)
                 Return True
             Catch ex As Exception
                 Return False
+            Finally
+                Bmp.Dispose()
             End Try
         End Function
 
@@ -798,7 +803,7 @@ Public Class Custom_Function
             Dim Sr As New StreamReader(File_Path_Name, System.Text.Encoding.Default)
             Line = ""
             Do While Not Sr.EndOfStream
-                Line = Sr.ReadLine
+                Line = Line & Sr.ReadLine & If(Sr.EndOfStream, "", vbCrLf)
             Loop
             Sr.Close()
             Return Line

@@ -7,7 +7,7 @@ Public Class DtForm
         ' 3 is Playing; a player starting out of turn is paused, waiting ready.
         If e.newState = 3 And Qsm = 0 Then
             DongTaiPlayer1.BringToFront()
-        Else
+        ElseIf Qsm <> 0 Then
             DongTaiPlayer1.Ctlcontrols.pause()
         End If
 
@@ -27,7 +27,7 @@ Public Class DtForm
     Private Sub DongTaiPlayer2_PlayStateChange(ByVal sender As Object, ByVal e As AxWMPLib._WMPOCXEvents_PlayStateChangeEvent) Handles DongTaiPlayer2.PlayStateChange
         If e.newState = 3 And Qsm = 1 Then
             DongTaiPlayer2.BringToFront()
-        Else
+        ElseIf Qsm <> 1 Then
             DongTaiPlayer2.Ctlcontrols.pause()
         End If
         If e.newState = 8 Then

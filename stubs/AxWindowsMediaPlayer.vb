@@ -1,7 +1,7 @@
 ' Stand-in for the Windows Media Player ActiveX control (AxWMPLib), a renderer that is not rebuilt here.
 ' It decodes no video: it plays a clip of fixed length, numbers its states as the real control does
-' (1 Stopped, 2 Paused, 3 Playing, 8 MediaEnded), raises PlayStateChange when the state changes,
-' and paints the file's name and its state.
+' (1 Stopped, 2 Paused, 3 Playing, 8 MediaEnded, 9 Transitioning, which play passes through first),
+' raises PlayStateChange when the state changes, and paints the file's name and its state.
 Imports System.ComponentModel
 
 Namespace AxWMPLib
@@ -41,8 +41,11 @@ Namespace AxWMPLib
         End Property
 
         Friend Sub Play()
-            If playState = 3 Then Return
+            If playState = 3 OrElse playState = 9 Then Return
             If playState <> 2 Then Position = 0
+            SetState(9)
+            ' A pause while it is transitioning holds it there.
+            If playState <> 9 Then Return
             StartedAt = Environment.TickCount
             ClipTimer.Interval = Math.Max(1, ClipLength - Position)
             ClipTimer.Start()
@@ -50,10 +53,11 @@ Namespace AxWMPLib
         End Sub
 
         Friend Sub Pause()
-            If playState <> 3 Then Return
-            ClipTimer.Stop()
-            Position += Environment.TickCount - StartedAt
-            SetState(2)
+            If playState = 3 Then
+                ClipTimer.Stop()
+                Position += Environment.TickCount - StartedAt
+            End If
+            If playState = 3 OrElse playState = 9 Then SetState(2)
         End Sub
 
         Private Sub ClipTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles ClipTimer.Tick
@@ -71,7 +75,7 @@ Namespace AxWMPLib
 
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
             e.Graphics.Clear(Color.Black)
-            Dim States() As String = {"Undefined", "Stopped", "Paused", "Playing", "", "", "", "", "MediaEnded"}
+            Dim States() As String = {"Undefined", "Stopped", "Paused", "Playing", "", "", "", "", "MediaEnded", "Transitioning"}
             e.Graphics.DrawString(Name & vbCrLf & IO.Path.GetFileName(_URL) & vbCrLf & States(playState), Font, Brushes.White, 4, 4)
         End Sub
 

@@ -8,6 +8,7 @@ Public Class DataTests
     <Fact>
     Public Sub ConversionsRoundTrip()
         Assert.Equal("a+b&c=d%40e%2C", Convert.URL编码("a b&c=d@e,"))
+        Assert.Equal("%E5%A3%81+a", Convert.URL编码("壁 a"))
         Assert.Equal("a b@c/", Convert.URL解码("a+b%40c%2F"))
         Assert.Equal(New Byte() {&HC1, &H58, &H61, 0}, Convert.String_Byte("壁a"))
         Assert.Equal("壁a", Convert.Byte_String(Convert.String_Byte("壁a")))
@@ -45,8 +46,14 @@ Public Class DataTests
         Assert.NotEqual("壁纸 wallpaper", Secret)
         Assert.Equal("壁纸 wallpaper", Algorithm.DES解码(Secret, "key", "iv"))
         Assert.Equal(vbTab, Algorithm.DES解码(Secret, "other", "iv"))
+        Assert.Equal("", Algorithm.DES编码("壁纸 wallpaper", "密钥", "iv"))
         Assert.Equal("YWJj", Algorithm.Base64编码("abc"))
         Assert.Equal("abc", Algorithm.Base64解码("YWJj"))
+        ' Bad input shows the function's own message box; the timer answers it.
+        Using Answer As New Timer With {.Interval = 300, .Enabled = True}
+            AddHandler Answer.Tick, Sub() Application.OpenForms.Cast(Of Form).ToList.ForEach(Sub(F) F.Close())
+            Assert.Equal("", Algorithm.Base64解码("not base64!"))
+        End Using
     End Sub
 
     <Fact>
@@ -79,7 +86,7 @@ Public Class DataTests
         End Using
 
         IO.File.WriteAllText(File, "first" & vbLf & "last" & vbLf)
-        Assert.Equal("last", Method.Get_File(File))
+        Assert.Equal("first" & vbCrLf & "last", Method.Get_File(File))
 
         Dim Mark As String = File & ".mark"
         IO.File.WriteAllText(File, "#!/bin/sh" & vbLf & "touch '" & Mark & "'" & vbLf)

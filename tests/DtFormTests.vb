@@ -21,7 +21,7 @@ Public Class DtFormTests
         P1.URL = "clip.mp4"
         P2.URL = "clip.mp4"
         Form.Show()
-        Assert.Equal({"1:3", "2:2", "2:3"}, Events)
+        Assert.Equal({"1:9", "1:3", "2:2", "2:9"}, Events)
         Assert.Equal(0, Form.Controls.GetChildIndex(P1))
 
         PumpUntil(Function() Events.Contains("1:1"))
@@ -33,7 +33,7 @@ Public Class DtFormTests
         Assert.Equal({3, 2}, {P1.playState, P2.playState})
         Assert.Equal(0, Form.Controls.GetChildIndex(P1))
         Assert.Equal(Form.Controls.Count - 1, Form.Controls.GetChildIndex(P2))
-        Assert.Equal({"1:3", "2:2", "2:3", "2:3", "1:8", "1:2", "1:3", "1:1", "1:3", "2:8", "2:2", "2:3", "2:1"}, Events)
+        Assert.Equal({"1:9", "1:3", "2:2", "2:9", "2:9", "2:3", "1:8", "1:2", "1:9", "1:1", "1:9", "1:3", "2:8", "2:2", "2:9", "2:1"}, Events)
         Form.Close()
     End Sub
 End Class

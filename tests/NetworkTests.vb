@@ -53,6 +53,10 @@ Public Class NetworkTests
         Result = Http.Xc_HTTP("POST", Url & "save", "name=壁纸&id=7", "Content-Type: application/x-www-form-urlencoded" & vbCrLf & "User-Agent: part")
         Assert.Equal({"POST /save   a=1", "name=壁纸&id=7"}, Seen)
         Assert.Equal("壁纸 ok", Result(0))
+
+        Seen.Clear()
+        Http.Xc_HTTP("GET", Url & "one", "", "X-Wall: one")
+        Assert.Equal({"GET /one  one a=1", ""}, Seen)
     End Sub
 
     <Fact>
@@ -101,5 +105,18 @@ Public Class NetworkTests
         Assert.True(Arrived.TryTake(Got, 5000))
         Assert.Equal("41 42 43/3", Got)
         Tcp.Close()
+        Dim Receiver As Threading.Thread = GetType(Custom_Function.TCP_Socket).GetField("Send_Thread", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Tcp)
+        Assert.True(Receiver.Join(5000))
+
+        ' A peer that closes without an answer gives an empty reply, not a hang.
+        Threading.Tasks.Task.Run(Sub()
+                                     Using Client As TcpClient = Server.AcceptTcpClient
+                                         Client.GetStream.Read(New Byte(255) {}, 0, 256)
+                                     End Using
+                                 End Sub)
+        Tcp = New Custom_Function.TCP_Socket("127.0.0.1", CType(Server.LocalEndpoint, IPEndPoint).Port)
+        Dim Reply As Threading.Tasks.Task(Of Object) = Threading.Tasks.Task.Run(Function() Tcp.Send_Receive("01"))
+        Assert.True(Reply.Wait(5000))
+        Assert.Equal("", Reply.Result)
     End Sub
 End Class
