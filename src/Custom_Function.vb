@@ -214,9 +214,15 @@ Public Class Custom_Function
                         sTmp = Mid(sEncodedURL, iLoop, 1)
                         sTmp = Replace(sTmp, "+", " ")
                         If sTmp = "%" And Len(sEncodedURL) >= iLoop + 2 Then
-                            sTmp = Mid(sEncodedURL, iLoop + 1, 2)
-                            sTmp = Chr(Convert.ToInt32(CDec("&H" & sTmp)))
-                            iLoop = iLoop + 2
+                            ' A character may take several escaped bytes in a row.
+                            Dim Bytes As New List(Of Byte)
+                            Do
+                                sTmp = Mid(sEncodedURL, iLoop + 1, 2)
+                                Bytes.Add(Convert.ToInt32(CDec("&H" & sTmp)))
+                                iLoop = iLoop + 3
+                            Loop While Mid(sEncodedURL, iLoop, 1) = "%" And Len(sEncodedURL) >= iLoop + 2
+                            iLoop = iLoop - 1
+                            sTmp = System.Text.Encoding.Default.GetString(Bytes.ToArray)
                         End If
                         sRtn = sRtn & sTmp
                     Next

@@ -10,6 +10,7 @@ Public Class DataTests
         Assert.Equal("a+b&c=d%40e%2C", Convert.URL编码("a b&c=d@e,"))
         Assert.Equal("%E5%A3%81+a", Convert.URL编码("壁 a"))
         Assert.Equal("a b@c/", Convert.URL解码("a+b%40c%2F"))
+        Assert.Equal("壁 a", Convert.URL解码(Convert.URL编码("壁 a")))
         Assert.Equal(New Byte() {&HC1, &H58, &H61, 0}, Convert.String_Byte("壁a"))
         Assert.Equal("壁a", Convert.Byte_String(Convert.String_Byte("壁a")))
         Assert.Equal(New Byte() {1, 2, 3}, Convert.Byte_Add({1, 2}, {3}))
