@@ -248,8 +248,6 @@ Public Class Custom_Function
                             sTmp = BitConverter.ToString(System.Text.Encoding.Default.GetBytes(sTmp))
                             If sTmp = "20" Then
                                 sTmp = "+"
-                            ElseIf Len(sTmp) = 1 Then
-                                sTmp = "%0" & sTmp
                             Else
                                 sTmp = "%" & sTmp.Replace("-", "%")
                             End If
