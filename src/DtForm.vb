@@ -2,18 +2,18 @@ Public Class DtForm
     ''' <summary>
     ''' 0: DongTaiPlayer1 shows; 1: DongTaiPlayer2 shows.
     ''' </summary>
-    Dim Qsm As Integer
+    Dim ShownPlayer As Integer
     Private Sub DongTaiPlayer1_PlayStateChange(ByVal sender As Object, ByVal e As AxWMPLib._WMPOCXEvents_PlayStateChangeEvent) Handles DongTaiPlayer1.PlayStateChange
         ' 3 is Playing; a player starting out of turn is paused, waiting ready.
-        If e.newState = 3 And Qsm = 0 Then
+        If e.newState = 3 And ShownPlayer = 0 Then
             DongTaiPlayer1.BringToFront()
-        ElseIf Qsm <> 0 Then
+        ElseIf ShownPlayer <> 0 Then
             DongTaiPlayer1.Ctlcontrols.pause()
         End If
 
         ' 8 is MediaEnded; the other player starts first, so no gap shows.
         If e.newState = 8 Then
-            Qsm = 1
+            ShownPlayer = 1
             DongTaiPlayer2.Ctlcontrols.play()
             DongTaiPlayer1.SendToBack()
 
@@ -25,13 +25,13 @@ Public Class DtForm
     End Sub
 
     Private Sub DongTaiPlayer2_PlayStateChange(ByVal sender As Object, ByVal e As AxWMPLib._WMPOCXEvents_PlayStateChangeEvent) Handles DongTaiPlayer2.PlayStateChange
-        If e.newState = 3 And Qsm = 1 Then
+        If e.newState = 3 And ShownPlayer = 1 Then
             DongTaiPlayer2.BringToFront()
-        ElseIf Qsm <> 1 Then
+        ElseIf ShownPlayer <> 1 Then
             DongTaiPlayer2.Ctlcontrols.pause()
         End If
         If e.newState = 8 Then
-            Qsm = 0
+            ShownPlayer = 0
             DongTaiPlayer1.Ctlcontrols.play()
             DongTaiPlayer2.SendToBack()
 
