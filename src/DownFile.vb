@@ -12,10 +12,10 @@ Public Class DownFile
     Public DownloadFileJieGuo As String
     Private Declare Function URLDownloadToFile Lib "urlmon" Alias "URLDownloadToFileA" (ByVal pCaller As Integer, ByVal szURL As String, ByVal szFileName As String, ByVal dwReserved As Integer, ByVal lpfnCB As Integer) As Integer
     Public Sub Down()
-        Dim aaa As Integer
+        Dim Result As Integer
         ' Blocks until the transfer ends; any nonzero result counts as failure.
-        aaa = URLDownloadToFile(0, Url, File, 0, 0)
-        If aaa = 0 Then
+        Result = URLDownloadToFile(0, Url, File, 0, 0)
+        If Result = 0 Then
             '0表示文件下载完成
             DownloadFileJieGuo = "下载完成√"
         Else
