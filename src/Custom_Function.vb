@@ -218,7 +218,7 @@ Public Class Custom_Function
                             Dim Bytes As New List(Of Byte)
                             Do
                                 sTmp = Mid(sEncodedURL, iLoop + 1, 2)
-                                Bytes.Add(Convert.ToInt32(CDec("&H" & sTmp)))
+                                Bytes.Add(CByte("&H" & sTmp))
                                 iLoop = iLoop + 3
                             Loop While Mid(sEncodedURL, iLoop, 1) = "%" And Len(sEncodedURL) >= iLoop + 2
                             iLoop = iLoop - 1
@@ -626,7 +626,7 @@ Public Class Custom_Function
             Dim sRtn As String = ""
             Rand = New Random
             For i As Integer = 1 To MaxInt
-                Num = CInt(Rand.Next(0, 10).ToString)
+                Num = Rand.Next(0, 10)
                 sRtn = sRtn & CStr(Num)
             Next
             Return sRtn
@@ -680,7 +680,7 @@ Public Class Custom_Function
             UA_List.Add("Mozilla/5.0 (Windows NT 6.1) AppleWebKit/536.3 (KHTML, like Gecko) Chrome/19.0.1061.1 Safari/536.3")
             UA_List.Add("Mozilla/5.0 (Windows NT 6.2) AppleWebKit/536.3 (KHTML, like Gecko) Chrome/19.0.1061.0 Safari/536.3")
             Rand = New Random
-            Return UA_List(CInt(Rand.Next(UA_List.Count).ToString)).ToString
+            Return UA_List(Rand.Next(UA_List.Count)).ToString
         End Function
 
         Public Function CookieGet(ByVal Html As String) As Object
