@@ -532,7 +532,7 @@ Public Class Custom_Function
         End Function
 
         Public Function Base64编码(ByVal 输入 As String) As String
-            Dim Bytes() As Byte = System.Text.Encoding.GetEncoding(0).GetBytes(输入)
+            Dim Bytes() As Byte = System.Text.Encoding.Default.GetBytes(输入)
             Try
                 Return Convert.ToBase64String(Bytes)
             Catch ex As Exception
@@ -545,7 +545,7 @@ Public Class Custom_Function
             Dim Bytes() As Byte
             Try
                 Bytes = Convert.FromBase64String(输入)
-                Return System.Text.Encoding.GetEncoding(0).GetString(Bytes)
+                Return System.Text.Encoding.Default.GetString(Bytes)
             Catch ex As Exception
                 MsgBox("对不起，发生了错误..." & vbCrLf & "请重试！", MsgBoxStyle.Exclamation, "对不起！")
                 Return ""
