@@ -300,7 +300,6 @@ Public Class Custom_Function
         Public Function Image_Base64(ByVal ImageByte As Image) As String
             Dim Bytes() As Byte
             Dim Length As Integer
-            Dim Base64 As String
             Dim Bmp As New Bitmap(ImageByte)
             Dim Ms As New MemoryStream
             Bmp.Save(Ms, Imaging.ImageFormat.Png)
@@ -309,8 +308,7 @@ Public Class Custom_Function
             Ms.Position = 0
             Ms.Read(Bytes, 0, Length)
             Ms.Close()
-            Base64 = Convert.ToBase64String(Bytes)
-            Return Base64
+            Return Convert.ToBase64String(Bytes)
         End Function
 
         Public Function Base64_Image(ByVal ImageBase64String As String) As Bitmap
@@ -347,21 +345,18 @@ Public Class Custom_Function
 
             Public Function StrToHex(ByVal str As String) As Object
                 Dim Bytes() As Byte = System.Text.Encoding.UTF8.GetBytes(str.Trim)
-                Dim sRtn As Object = BitConverter.ToString(Bytes).Replace("-", " ") & " "
-                Return sRtn
+                Return BitConverter.ToString(Bytes).Replace("-", " ") & " "
             End Function
 
             Public Function HexToStr(ByVal HexStr As String) As String
                 Dim Bytes() As Byte
-                Dim sRtn As String
                 Dim i As Integer
                 Dim HexArr() As String = Split(HexStr.Trim, " ")
                 Bytes = New Byte(HexArr.Length - 1) {}
                 For i = 0 To HexArr.Length - 1
                     Bytes(i) = CByte(Val("&h" & HexArr(i)))
                 Next
-                sRtn = System.Text.Encoding.UTF8.GetString(Bytes)
-                Return sRtn
+                Return System.Text.Encoding.UTF8.GetString(Bytes)
             End Function
 
             Public Function IntToHex(ByVal str As String) As Object
@@ -382,8 +377,7 @@ Public Class Custom_Function
 
             Public Function HexToInt(ByVal str As String) As Object
                 str = Replace(str, " ", "")
-                Dim sRtn As String = CStr(CLng("&H" & str))
-                Return sRtn
+                Return CStr(CLng("&H" & str))
             End Function
 
             Public Function HexStrToByte(ByVal HexStr As String) As Byte()
@@ -606,8 +600,7 @@ Public Class Custom_Function
         End Function
 
         Public Function UnToCn(ByVal StrText As String) As Object
-            Dim JsCode As String = ""
-            JsCode = "function decodeUnicode(str){str=str.replace(/\\/g,""%"");return unescape(str);}function UnToCn(str){var text=str;return decodeUnicode(text)}"
+            Dim JsCode As String = "function decodeUnicode(str){str=str.replace(/\\/g,""%"");return unescape(str);}function UnToCn(str){var text=str;return decodeUnicode(text)}"
             Dim Js As Object = CreateObject("MSScriptControl.ScriptControl")
             Js.AllowUI = True
             Js.language = "JavaScript"
