@@ -557,7 +557,6 @@ Public Class Custom_Function
             If InStr(1, Html, QmTxt) = 0 Then
                 sRtn = ""
             ElseIf HmTxt = "" Then
-                StartPos = 0
                 StartPos = InStr(1, Html, QmTxt) + Len(QmTxt)
                 If InStr(StartPos, Html, HmTxt) = 0 Then
                     sRtn = ""
@@ -565,8 +564,6 @@ Public Class Custom_Function
                     sRtn = Mid(Html, StartPos)
                 End If
             Else
-                StartPos = 0
-                EndPos = 0
                 StartPos = InStr(1, Html, QmTxt) + Len(QmTxt)
                 EndPos = InStr(StartPos, Html, HmTxt)
                 If InStr(StartPos, Html, HmTxt) = 0 Then
