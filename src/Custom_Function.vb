@@ -6,7 +6,7 @@ Public Class Custom_Function
 
     '' HTTP类
     Public Class HTTP_WinHttp
-        Private Xml_Http As WinHttp.WinHttpRequest
+        Private WinHttp_Request As WinHttp.WinHttpRequest
         Private DataEx As New Custom_Function.Data_处理
         Public Cookie As String
         Private Html_Txt As String
@@ -14,10 +14,10 @@ Public Class Custom_Function
 
         Public Sub New(Optional ByVal Cookies As String = "", Optional ByVal Ip_Prot As String = "")
             Cookie = Cookies
-            Xml_Http = New WinHttp.WinHttpRequest
-            Xml_Http.SetProxy(0)
+            WinHttp_Request = New WinHttp.WinHttpRequest
+            WinHttp_Request.SetProxy(0)
             If Ip_Prot <> "" Then
-                Xml_Http.SetProxy(2, Ip_Prot)
+                WinHttp_Request.SetProxy(2, Ip_Prot)
             End If
         End Sub
 
@@ -26,7 +26,7 @@ Public Class Custom_Function
             Dim Head() As String
             Dim i As Integer
             Try
-                With Xml_Http
+                With WinHttp_Request
                     .SetTimeouts(5000, 5000, 5000, 5000)
                     .Open(Header(0).Trim, Header(1).Trim, True)
                     Heads = Split(Header(3).Trim, vbCrLf)
